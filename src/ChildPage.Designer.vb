@@ -51,7 +51,7 @@ Partial Public Class ChildPage
             Order(0) = ListViewItemComparer.ComparerMode.String
             Order(1) = ListViewItemComparer.ComparerMode.String
             Order(2) = ListViewItemComparer.ComparerMode.DateTime
-            .Order = Order
+            .TypeOfComparison = Order
         End With
         RootListView.ListViewItemSorter = lvRootItemSorter
         '

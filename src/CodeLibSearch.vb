@@ -57,7 +57,7 @@ Imports System.Windows.Forms
     Private Sub SearchSortColumn(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles SearchList.ColumnClick
         Me.Cursor = Cursors.WaitCursor
         ' The comparer reads its column when Sort runs, so it must be set before Sort is called.
-        Me.lvSearchItemSorter.col = e.Column
+        Me.lvSearchItemSorter.Column = e.Column
         Me.SearchList.Sort()
         lvSearchPrevSortColumn = e.Column
         Me.Cursor = Cursors.Default

@@ -82,6 +82,7 @@ Public Class CodeLibVS
         CodeLibVS_LoadToolBar()
         CodeLibVS_LoadTreeView()
         CodeLibVS_GetDBInfo()
+        LastState()
     End Sub
 
     Public Shared Function GetToolBarBitmap(ByVal name As String) As Bitmap
@@ -325,6 +326,154 @@ Public Class CodeLibVS
         End If
     End Sub
 
+    Public Sub OpenCodeLib(ByVal strPath As String, ByVal bOpenedByUser As Boolean)
+        Dim strName As String = Path.GetFileNameWithoutExtension(strPath)
+        Dim strPrevMDB As String = gVariables.strMDB
+        Dim libPage As New ChildPage(Me)
+        Dim tnLibrary As New TreeNode(strName, 0, 1)
+        Dim htItems As New Hashtable
+
+        ' A library already open is not added again.
+        If gVariables.collTabPages.Contains(strName) Then Exit Sub
+
+        libPage.Text = strName
+        libPage.MdbPath = strPath
+        tnLibrary.Tag = 0
+        libPage.CurNodeKeys.Add(tnLibrary, "0")
+        gVariables.htPassword(strName) = ""
+        gVariables.strMDB = strName
+
+        Try
+            libPage.OpenConnection()
+
+            ' Every item but the deleted ones becomes a node, keyed by its ID; ParentID 0 is
+            ' the top level.
+            gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand("SELECT ID, ParentID, Description, bChild, DateAdded, [Password] FROM [CodeItems] WHERE bDelete = 0 ORDER BY ID", libPage.Connection)
+            gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
+            While gVariables.OleDbReader.Read()
+                tnNew = New TreeNode(gVariables.OleDbReader("Description").ToString)
+                tnNew.Tag = CInt(gVariables.OleDbReader("ID"))
+                libPage.CurNodeKeys.Add(tnNew, CStr(tnNew.Tag))
+                htItems.Add(tnNew, New Object() {CStr(gVariables.OleDbReader("ParentID")), CBool(gVariables.OleDbReader("bChild")), gVariables.OleDbReader("DateAdded").ToString})
+                If gVariables.OleDbReader("Password").ToString <> "" Then libPage.arrNodePass.Add(tnNew.Tag)
+            End While
+            gVariables.OleDbReader.Close()
+            gVariables.OleDbComm.Dispose()
+        Catch ex As Exception
+            MessageBox.Show("'" & strPath & "' is not a code library: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            libPage.CloseConnection()
+            libPage.Dispose()
+            gVariables.htPassword.Remove(strName)
+            gVariables.strMDB = strPrevMDB
+            Exit Sub
+        End Try
+
+        ' The library node is key "0", so top-level items and those whose parent is deleted go
+        ' under it.
+        For Each tnItem As TreeNode In htItems.Keys
+            If libPage.CurNodeKeys.Contains(CStr(htItems(tnItem)(0))) Then
+                tnParent = CType(libPage.CurNodeKeys.Item(CStr(htItems(tnItem)(0))), TreeNode)
+            Else
+                tnParent = tnLibrary
+            End If
+            tnParent.Nodes.Add(tnItem)
+        Next
+
+        ' Images as tvCodeItems_BeforeCollapse gives them: 2 for a node with children, 5 and 6
+        ' for one without.
+        For Each tnItem As TreeNode In htItems.Keys
+            If tnItem.Nodes.Count > 0 Then
+                tnItem.ImageIndex = 2
+                tnItem.SelectedImageIndex = 2
+            Else
+                tnItem.ImageIndex = 5
+                tnItem.SelectedImageIndex = 6
+            End If
+            AddRootListItem(libPage, tnItem, CBool(htItems(tnItem)(1)), CStr(htItems(tnItem)(2)))
+        Next
+
+        gVariables.collTabPages.Add(libPage, strName)
+        gVariables.curTabPage = libPage
+        gVariables.mdbPath = strPath
+        ViewerControl.tabRoot.TabPages.Add(libPage)
+        CodeItemsTree.Nodes.Item(0).Nodes.Add(tnLibrary)
+
+        If bOpenedByUser Then
+            CodeItemsTree.SelectedNode = tnLibrary
+        End If
+    End Sub
+
+    Private Sub CloseCodeLib(ByVal strName As String, ByVal bClosedByUser As Boolean)
+        If strName = "" Then strName = gVariables.strMDB
+        Dim libPage As ChildPage = CType(gVariables.collTabPages.Item(strName), ChildPage)
+
+        libPage.CloseConnection()
+        CType(libPage.CurNodeKeys.Item("0"), TreeNode).Remove()
+        gVariables.collTabPages.Remove(strName)
+        gVariables.htPassword.Remove(strName)
+        RemoveSearchItems(strName)
+        ClearViewer()
+        ViewerControl.tabRoot.TabPages.Remove(libPage)
+        libPage.Dispose()
+
+        ' Makes a library still open the current one; with none left, the tree is reset.
+        tbRootSelectedIndex = -1
+        tabRoot_SelectedIndexChanged(Me, Nothing)
+    End Sub
+
+    Private Sub LoadCodeGrid()
+        Dim selNode As TreeNode = CodeItemsTree.SelectedNode
+        If selNode Is Nothing Then Exit Sub
+
+        ' Segment 1 of the path names the node's library; the root has none.
+        If selNode.FullPath.IndexOf("\") > -1 Then
+            gVariables.curTabPage = CType(gVariables.collTabPages.Item(Split(selNode.FullPath, "\")(1)), ChildPage)
+            gVariables.strMDB = gVariables.curTabPage.Text
+            gVariables.mdbPath = gVariables.curTabPage.MdbPath
+            ViewerControl.tabRoot.SelectedTab = gVariables.curTabPage
+        End If
+
+        If selNode.Tag Is Nothing OrElse CInt(selNode.Tag) = 0 Then
+            Returning("tbRoot")
+            Exit Sub
+        End If
+
+        ClearViewer()
+        gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand("SELECT Code, NotesText FROM [CodeItems] WHERE [ID]=?", gVariables.curTabPage.Connection)
+        gVariables.OleDbComm.Parameters.AddWithValue("@ID", CInt(selNode.Tag))
+        gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
+        If gVariables.OleDbReader.Read() Then
+            ViewerControl.teText.Text = gVariables.OleDbReader("Code").ToString
+            ViewerControl.txtNotes.Text = gVariables.OleDbReader("NotesText").ToString
+        End If
+        gVariables.OleDbReader.Close()
+        gVariables.OleDbComm.Dispose()
+
+        gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand("SELECT ID, FileName, FileType, DateAdded, FileSize FROM [CodeFiles] WHERE [CodeID]=?", gVariables.curTabPage.Connection)
+        gVariables.OleDbComm.Parameters.AddWithValue("@CodeID", CInt(selNode.Tag))
+        gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
+        While gVariables.OleDbReader.Read()
+            AddFileItem(gVariables.OleDbReader("FileName").ToString, CInt(gVariables.OleDbReader("ID")), gVariables.OleDbReader("FileType").ToString, gVariables.OleDbReader("DateAdded").ToString, CLng(gVariables.OleDbReader("FileSize")))
+        End While
+        gVariables.OleDbReader.Close()
+        gVariables.OleDbComm.Dispose()
+
+        gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand("SELECT Reference FROM [CodeReferences] WHERE [CodeID]=?", gVariables.curTabPage.Connection)
+        gVariables.OleDbComm.Parameters.AddWithValue("@CodeID", CInt(selNode.Tag))
+        gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
+        While gVariables.OleDbReader.Read()
+            ViewerControl.lvReferences.Items.Add(gVariables.OleDbReader("Reference").ToString)
+        End While
+        gVariables.OleDbReader.Close()
+        gVariables.OleDbComm.Dispose()
+
+        For Each tnChild As TreeNode In selNode.Nodes
+            AddContentItem(tnChild.Text, CInt(tnChild.Tag))
+        Next
+
+        Returning("tbContent")
+    End Sub
+
     Private Sub Returning(ByVal tabName As String)
         If Not gVariables.ViewerWindow.Visible Then
             gVariables.ViewerWindow.Visible = True
@@ -341,7 +490,7 @@ Public Class CodeLibVS
         End Select
     End Sub
 
-    Private Sub tvCodeItems_BeforeSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
+    Private Sub tvCodeItems_BeforeSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles CodeItemsTree.BeforeSelect
         Dim iNodeTag As Integer
         Dim libPage As ChildPage
 
@@ -400,13 +549,13 @@ Public Class CodeLibVS
         Next
     End Sub
 
-    Private Sub tvCodeItems_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tvCodeItems_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles CodeItemsTree.AfterSelect
         LoadCodeGrid()
         ' Focus returns to the tree after the grid loads.
         CodeItemsTree.Select()
     End Sub
 
-    Private Sub tvCodeItems_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tvCodeItems_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles CodeItemsTree.BeforeExpand
 
         If e.Node.Tag Is Nothing Then
             e.Node.ImageIndex = 14
@@ -429,7 +578,7 @@ Public Class CodeLibVS
         End If
     End Sub
 
-    Private Sub tvCodeItems_BeforeCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tvCodeItems_BeforeCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles CodeItemsTree.BeforeCollapse
 
 
         If e.Node.Tag Is Nothing Then
@@ -452,7 +601,7 @@ Public Class CodeLibVS
 
     End Sub
 
-    Private Sub tvCodeItems_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub tvCodeItems_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CodeItemsTree.KeyUp
         If e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down OrElse e.KeyCode = Keys.PageUp OrElse e.KeyCode = Keys.PageDown OrElse e.KeyCode = Keys.Home OrElse e.KeyCode = Keys.End Then
             ' While a search runs, navigation keys are marked handled.
             If gVariables.isProcessing Then
@@ -605,13 +754,13 @@ Public Class CodeLibVS
         End If
     End Sub
 
-    Private Sub CloseMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CloseMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CloseMenuItem.Click
         If gVariables.collTabPages.Count > 0 Then
             CloseCodeLib("", True)
         End If
     End Sub
 
-    Private Sub CloseAllMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CloseAllMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CloseAllMenuItem.Click
         Dim intTabs As Integer
         Dim intTem As Integer
 

@@ -397,6 +397,8 @@ Public Class CodeLibVS
         gVariables.mdbPath = strPath
         ViewerControl.tabRoot.TabPages.Add(libPage)
         CodeItemsTree.Nodes.Item(0).Nodes.Add(tnLibrary)
+        ' The items were joined outside the tree, so the sorted tree sorts them now.
+        CodeItemsTree.Sort()
 
         If bOpenedByUser Then
             CodeItemsTree.SelectedNode = tnLibrary
@@ -413,7 +415,10 @@ Public Class CodeLibVS
         gVariables.htPassword.Remove(strName)
         RemoveSearchItems(strName)
         ClearViewer()
+        ' The tab goes unheard: the call below resyncs once the library is gone.
+        RemoveHandler ViewerControl.tabRoot.SelectedIndexChanged, AddressOf tabRoot_SelectedIndexChanged
         ViewerControl.tabRoot.TabPages.Remove(libPage)
+        AddHandler ViewerControl.tabRoot.SelectedIndexChanged, AddressOf tabRoot_SelectedIndexChanged
         libPage.Dispose()
 
         ' Makes a library still open the current one; with none left, the tree is reset.
@@ -423,7 +428,8 @@ Public Class CodeLibVS
 
     Private Sub LoadCodeGrid()
         Dim selNode As TreeNode = CodeItemsTree.SelectedNode
-        If selNode Is Nothing Then Exit Sub
+        ' Mono keeps a node cleared from the tree as its selected node.
+        If selNode Is Nothing OrElse selNode.TreeView Is Nothing Then Exit Sub
 
         ' Segment 1 of the path names the node's library; the root has none.
         If selNode.FullPath.IndexOf("\") > -1 Then

@@ -123,7 +123,8 @@ Namespace System.Data.OleDb
             Dim intPos As Integer = 0
             While intPos < strPattern.Length
                 Dim chrCurrent As Char = strPattern(intPos)
-                Dim intClose As Integer = strPattern.IndexOf("]"c, intPos + 2)
+                Dim intClose As Integer = -1
+                If intPos + 2 <= strPattern.Length Then intClose = strPattern.IndexOf("]"c, intPos + 2)
                 If chrCurrent = "%"c Then
                     sbRegex.Append(".*")
                 ElseIf chrCurrent = "_"c Then

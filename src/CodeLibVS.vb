@@ -328,14 +328,14 @@ Public Class CodeLibVS
 
     Public Sub OpenCodeLib(ByVal strPath As String, ByVal bOpenedByUser As Boolean)
         Dim strName As String = Path.GetFileNameWithoutExtension(strPath)
-        Dim strPrevMDB As String = gVariables.strMDB
-        Dim libPage As New ChildPage(Me)
-        Dim tnLibrary As New TreeNode(strName, 0, 1)
-        Dim htItems As New Hashtable
 
         ' A library already open is not added again.
         If gVariables.collTabPages.Contains(strName) Then Exit Sub
 
+        Dim strPrevMDB As String = gVariables.strMDB
+        Dim libPage As New ChildPage(Me)
+        Dim tnLibrary As New TreeNode(strName, 0, 1)
+        Dim htItems As New Hashtable
         libPage.Text = strName
         libPage.MdbPath = strPath
         tnLibrary.Tag = 0
@@ -445,39 +445,33 @@ Public Class CodeLibVS
         End If
 
         ClearViewer()
-        gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand("SELECT Code, NotesText FROM [CodeItems] WHERE [ID]=?", gVariables.curTabPage.Connection)
-        gVariables.OleDbComm.Parameters.AddWithValue("@ID", CInt(selNode.Tag))
-        gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
-        If gVariables.OleDbReader.Read() Then
+        ReadItemRows("SELECT Code, NotesText FROM [CodeItems] WHERE [ID]=?", CInt(selNode.Tag), Sub()
             ViewerControl.teText.Text = gVariables.OleDbReader("Code").ToString
             ViewerControl.txtNotes.Text = gVariables.OleDbReader("NotesText").ToString
-        End If
-        gVariables.OleDbReader.Close()
-        gVariables.OleDbComm.Dispose()
-
-        gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand("SELECT ID, FileName, FileType, DateAdded, FileSize FROM [CodeFiles] WHERE [CodeID]=?", gVariables.curTabPage.Connection)
-        gVariables.OleDbComm.Parameters.AddWithValue("@CodeID", CInt(selNode.Tag))
-        gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
-        While gVariables.OleDbReader.Read()
-            AddFileItem(gVariables.OleDbReader("FileName").ToString, CInt(gVariables.OleDbReader("ID")), gVariables.OleDbReader("FileType").ToString, gVariables.OleDbReader("DateAdded").ToString, CLng(gVariables.OleDbReader("FileSize")))
-        End While
-        gVariables.OleDbReader.Close()
-        gVariables.OleDbComm.Dispose()
-
-        gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand("SELECT Reference FROM [CodeReferences] WHERE [CodeID]=?", gVariables.curTabPage.Connection)
-        gVariables.OleDbComm.Parameters.AddWithValue("@CodeID", CInt(selNode.Tag))
-        gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
-        While gVariables.OleDbReader.Read()
-            ViewerControl.lvReferences.Items.Add(gVariables.OleDbReader("Reference").ToString)
-        End While
-        gVariables.OleDbReader.Close()
-        gVariables.OleDbComm.Dispose()
+        End Sub)
+        ReadItemRows("SELECT ID, FileName, FileType, DateAdded, FileSize FROM [CodeFiles] WHERE [CodeID]=?", CInt(selNode.Tag), Sub() AddFileItem(gVariables.OleDbReader("FileName").ToString, CInt(gVariables.OleDbReader("ID")), gVariables.OleDbReader("FileType").ToString, gVariables.OleDbReader("DateAdded").ToString, CLng(gVariables.OleDbReader("FileSize"))))
+        ReadItemRows("SELECT Reference FROM [CodeReferences] WHERE [CodeID]=?", CInt(selNode.Tag), Sub() ViewerControl.lvReferences.Items.Add(gVariables.OleDbReader("Reference").ToString))
 
         For Each tnChild As TreeNode In selNode.Nodes
             AddContentItem(tnChild.Text, CInt(tnChild.Tag))
         Next
 
         Returning("tbContent")
+    End Sub
+
+    ''' <summary>
+    ''' Runs a query of the current library whose one ? mark is an item's ID, calling addRow
+    ''' for each row of OleDbReader.
+    ''' </summary>
+    Private Sub ReadItemRows(ByVal strSql As String, ByVal intID As Integer, ByVal addRow As Action)
+        gVariables.OleDbComm = New System.Data.OleDb.OleDbCommand(strSql, gVariables.curTabPage.Connection)
+        gVariables.OleDbComm.Parameters.AddWithValue("@ID", intID)
+        gVariables.OleDbReader = gVariables.OleDbComm.ExecuteReader()
+        While gVariables.OleDbReader.Read()
+            addRow()
+        End While
+        gVariables.OleDbReader.Close()
+        gVariables.OleDbComm.Dispose()
     End Sub
 
     Private Sub Returning(ByVal tabName As String)

@@ -257,6 +257,12 @@ Imports System.Runtime.InteropServices
                         gVariables.ContentsWindow.Visible = True
                         gVariables._CodeLibVS.CreateToolWindows()
                     Catch eex As NotImplementedException
+                        ' A window made before the failure is closed, so that neither the retry
+                        ' nor a later click is left with it.
+                        If Not gVariables.ContentsWindow Is Nothing Then
+                            gVariables.ContentsWindow.Close(vsSaveChanges.vsSaveChangesNo)
+                        End If
+                        gVariables.ContentsWindow = Nothing
                         If Not HasRun Then
                             HasRun = True
                             Continue While
@@ -265,6 +271,10 @@ Imports System.Runtime.InteropServices
                         handled = False
                         Return
                     Catch ex As System.Exception
+                        If Not gVariables.ContentsWindow Is Nothing Then
+                            gVariables.ContentsWindow.Close(vsSaveChanges.vsSaveChangesNo)
+                        End If
+                        gVariables.ContentsWindow = Nothing
                         MessageBox.Show(ex.ToString())
                         handled = False
                         Return

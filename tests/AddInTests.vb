@@ -31,8 +31,14 @@ Public Class AddInTests
     <Fact>
     Public Sub ClickingTheButtonOpensTheCodeLibraryWindowOnce()
         SaveSetting(gVariables.AppName, "Settings", "TextFont", "[Font: Name=DejaVu Sans Mono, Size=14, Units=3, GdiCharSet=1, GdiVerticalFont=False]")
-        SaveSetting(gVariables.AppName, "Settings", "TabIndent", "8")
+        SaveSetting(gVariables.AppName, "Settings", "TabIndent", "four")
+        Dim getShown As Func(Of String) = AnswerMessageBox()
         Restart()
+        Assert.StartsWith("System.InvalidCastException", getShown())
+        Assert.Null(gVariables.ContentsWindow)
+
+        SaveSetting(gVariables.AppName, "Settings", "TabIndent", "8")
+        ctlMain = ClickCodeLibButton()
 
         Assert.Equal("Code Library", gVariables.ContentsWindow.Caption)
         Assert.True(gVariables.ContentsWindow.Visible)

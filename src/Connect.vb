@@ -37,8 +37,7 @@ Imports System.Runtime.InteropServices
         ' Host and add-in objects go into shared gVariables so the other windows and Exec can
         ' reach them.
         gVariables.applicationObject = CType(application, EnvDTE._DTE)
-        Dim addInObject As Object = addInInst
-        gVariables.addInInstance = CType(addInObject, EnvDTE.AddIn)
+        gVariables.addInInstance = CType(addInInst, EnvDTE.AddIn)
         ' The toolbar button is only set up on startup or after-startup loads. Other connect
         ' modes skip it.
         If connectMode = ext_ConnectMode.ext_cm_AfterStartup OrElse connectMode = ext_ConnectMode.ext_cm_Startup Then
@@ -46,9 +45,7 @@ Imports System.Runtime.InteropServices
             Dim commands As EnvDTE.Commands = gVariables.applicationObject.Commands
             Dim commandbars As _CommandBars = gVariables.applicationObject.CommandBars
             Try
-                Dim cb3 As CommandBar = commandbars.Item("Standard")
-
-                Dim cbStandard As CommandBar = cb3
+                Dim cbStandard As CommandBar = commandbars.Item("Standard")
 
                 'Add to control
                 Dim cb As CommandBarButton
@@ -138,18 +135,18 @@ Imports System.Runtime.InteropServices
                         ' disposed.
                         Try
                             cmdCommand.Delete()
-                        Catch eeee As System.Exception
+                        Catch ex As System.Exception
                         End Try
                     End If
 
                     If Not gVariables._CodeLibVS Is Nothing Then
                         Try
                             gVariables._CodeLibVS.Dispose()
-                        Catch eex As System.Exception
+                        Catch ex As System.Exception
                         End Try
                         gVariables._CodeLibVS = Nothing
                     End If
-                Catch ex1 As System.Exception
+                Catch ex As System.Exception
                 Finally
                     ' Runs whether or not the removal above throws.
                     GC.Collect()
@@ -238,7 +235,7 @@ Imports System.Runtime.InteropServices
                             myRegProcess.StartInfo.FileName = "regsvr32"
                             myRegProcess.StartInfo.Arguments = "/s VSUserControlHost.dll"
                             myRegProcess.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
-                            Dim blSuccess As Boolean = myRegProcess.Start()
+                            myRegProcess.Start()
                             ' Waits for the registration to finish before the retry.
                             myRegProcess.WaitForExit()
                             myRegProcess.Dispose()
@@ -252,11 +249,10 @@ Imports System.Runtime.InteropServices
                         ' Loads type "CodeLibVS.CodeLibVS" from this assembly into the host.
                         ' The cast below fails if that type is renamed or moved.
                         ContentsWindowControlDocAsObject = ContentsWindowControlDoc.HostUserControl(System.Reflection.Assembly.GetExecutingAssembly().Location, "CodeLibVS.CodeLibVS")
-                        Dim asc3 As CodeLibVS = CType(ContentsWindowControlDocAsObject, CodeLibVS)
-                        gVariables._CodeLibVS = asc3
+                        gVariables._CodeLibVS = CType(ContentsWindowControlDocAsObject, CodeLibVS)
                         gVariables.ContentsWindow.Visible = True
                         gVariables._CodeLibVS.CreateToolWindows()
-                    Catch eex As NotImplementedException
+                    Catch ex As NotImplementedException
                         ' A window made before the failure is closed, so that neither the retry
                         ' nor a later click is left with it.
                         If Not gVariables.ContentsWindow Is Nothing Then
@@ -267,7 +263,7 @@ Imports System.Runtime.InteropServices
                             HasRun = True
                             Continue While
                         End If
-                        MessageBox.Show(eex.ToString())
+                        MessageBox.Show(ex.ToString())
                         handled = False
                         Return
                     Catch ex As System.Exception

@@ -65,7 +65,7 @@ Partial Class CodeLibVS
         Me.CloseMenuItem = New System.Windows.Forms.MenuItem
         Me.CloseAllMenuItem = New System.Windows.Forms.MenuItem
         Me.CloseContextMenu = New System.Windows.Forms.ContextMenu
-        Me.DropDownButton = New System.Windows.Forms.ToolBarButton
+        Me.SeparatorButton = New System.Windows.Forms.ToolBarButton
         Me.SearchButton = New System.Windows.Forms.ToolBarButton
         Me.SearchComboBox = New System.Windows.Forms.ComboBox
         Me.FileOpenDialog = New System.Windows.Forms.OpenFileDialog
@@ -99,7 +99,7 @@ Partial Class CodeLibVS
         '
         Me.MainToolBar.Appearance = System.Windows.Forms.ToolBarAppearance.Flat
         Me.MainToolBar.AutoSize = False
-        Me.MainToolBar.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.OpenButton, Me.CloseButton, Me.DropDownButton, Me.SearchButton})
+        Me.MainToolBar.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.OpenButton, Me.CloseButton, Me.SeparatorButton, Me.SearchButton})
         Me.MainToolBar.DropDownArrows = True
         Me.MainToolBar.ImageList = ToolImages
         Me.MainToolBar.Location = New System.Drawing.Point(0, 0)
@@ -137,7 +137,7 @@ Partial Class CodeLibVS
         '
         'ToolBarButton1
         '
-        Me.DropDownButton.Style = System.Windows.Forms.ToolBarButtonStyle.Separator
+        Me.SeparatorButton.Style = System.Windows.Forms.ToolBarButtonStyle.Separator
         '
         'tbbSearch
         '
@@ -167,7 +167,7 @@ Partial Class CodeLibVS
     Friend WithEvents CloseMenuItem As System.Windows.Forms.MenuItem
     Friend WithEvents CloseAllMenuItem As System.Windows.Forms.MenuItem
     Friend WithEvents CloseContextMenu As System.Windows.Forms.ContextMenu
-    Friend WithEvents DropDownButton As System.Windows.Forms.ToolBarButton
+    Friend WithEvents SeparatorButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents CodeItemsTree As System.Windows.Forms.TreeView
     Friend WithEvents FileOpenDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents SearchButton As System.Windows.Forms.ToolBarButton

@@ -44,8 +44,7 @@ Imports System.Windows.Forms
                 ' Enter counts only while the list has focus and at least one item is selected, so
                 ' an empty selection raises nothing.
                 If CType(sender, System.Windows.Forms.ListView).Focused Then
-                    Dim itemCount As Integer = CType(sender, System.Windows.Forms.ListView).SelectedItems.Count
-                    If itemCount > 0 Then
+                    If CType(sender, System.Windows.Forms.ListView).SelectedItems.Count > 0 Then
                         ' Passes Nothing as the event args, so ItemDoubleClicked handlers must not
                         ' read e.
                         lvDoubleClick_Selected(sender, Nothing)

@@ -86,9 +86,7 @@ Public Class CodeLibVS
     End Sub
 
     Public Shared Function GetToolBarBitmap(ByVal name As String) As Bitmap
-        Dim bp As Bitmap
-        bp = CType(rmToolBarItems.GetObject(name), Bitmap)
-        Return bp
+        Return CType(rmToolBarItems.GetObject(name), Bitmap)
     End Function
 
     Private Sub CodeLibVS_LoadToolBar()
@@ -106,8 +104,8 @@ Public Class CodeLibVS
         ReDim gVariables._Syntax(syntaxProvider.SyntaxModes.Count - 1)
 
         Dim intTemp As Integer = 0
-        For Each sModeName As ICSharpCode.TextEditor.Document.SyntaxMode In syntaxProvider.SyntaxModes
-            gVariables._Syntax(intTemp) = sModeName.Name
+        For Each smMode As ICSharpCode.TextEditor.Document.SyntaxMode In syntaxProvider.SyntaxModes
+            gVariables._Syntax(intTemp) = smMode.Name
             intTemp += 1
         Next
 
@@ -295,13 +293,13 @@ Public Class CodeLibVS
 
     Private Sub CloseAllDB(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim intTabs As Integer
-        Dim intTem As Integer
+        Dim intTemp As Integer
 
         intTabs = gVariables.collTabPages.Count
 
         ' The count is taken once before the loop; each pass closes whichever library strMDB
         ' names at that moment.
-        For intTem = 0 To intTabs - 1
+        For intTemp = 0 To intTabs - 1
             CloseCodeLib(gVariables.strMDB, False)
         Next
     End Sub
@@ -494,7 +492,7 @@ Public Class CodeLibVS
         Dim iNodeTag As Integer
         Dim libPage As ChildPage
 
-        Dim selNode As TreeNode = CType(e.Node, TreeNode)
+        Dim selNode As TreeNode = e.Node
         ' The root node has no separator in its path and belongs to no library, so it is never
         ' checked.
         If selNode.FullPath.IndexOf("\") = -1 Then Exit Sub
@@ -515,8 +513,8 @@ Public Class CodeLibVS
                         .Text = "Node Password Protection"
                         .lblMode.Text = "Node '" & e.Node.Text & "' is password protected."
 
-                        ' 1 is DialogResult.OK; any other result cancels the selection.
-                        If .ShowDialog = 1 Then
+                        ' Any result but OK cancels the selection.
+                        If .ShowDialog = DialogResult.OK Then
 
                             ' The placeholders are bound by position, so ID must be added
                             ' before Password. The typed password is encoded with ConvEnc and
@@ -762,13 +760,13 @@ Public Class CodeLibVS
 
     Private Sub CloseAllMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CloseAllMenuItem.Click
         Dim intTabs As Integer
-        Dim intTem As Integer
+        Dim intTemp As Integer
 
         intTabs = gVariables.collTabPages.Count
 
         ' The count is taken once before the loop; each pass closes whichever library strMDB
         ' names at that moment.
-        For intTem = 0 To intTabs - 1
+        For intTemp = 0 To intTabs - 1
             CloseCodeLib(gVariables.strMDB, False)
         Next
     End Sub
